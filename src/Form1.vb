@@ -82,6 +82,10 @@ Partial Class Form1
             altitudeCount = altitudeCount + 1
         Loop
         altitudeEnd = CInt(srLine.Substring(srLine.LastIndexOf(vbTab) + 1))
+        If altitudeEnd > altitudePeek Then
+            altitudePeek = altitudeEnd
+            altitudeCountPeek = altitudeCount
+        End If
         srHrm.Close()
 
         ' Values outside -7000..7000 make the Value setter throw.
@@ -725,7 +729,9 @@ Partial Class Form1
         regKey = Registry.CurrentUser
         regKey = regKey.OpenSubKey("software\PoorProTrainer")
 
-        ' The defaults for TextBox3 and TextBox4 are set only when the key exists.
+        ' Defaults for TextBox3 and TextBox4; stored text3 and text4 replace them below.
+        TextBox3.Text = "0.0003"
+        TextBox4.Text = "30"
         If IsNothing(regKey) = False Then
             If regKey.GetValue("Path") <> "" Then
                 OpenFileDialog1.InitialDirectory = regKey.GetValue("Path")
@@ -748,11 +754,9 @@ Partial Class Form1
             If IsNothing(regKey.GetValue("check6")) = False Then
                 CheckBox6.Checked = regKey.GetValue("check6")
             End If
-            TextBox3.Text = "0.0003"
             If IsNothing(regKey.GetValue("text3")) = False Then
                 TextBox3.Text = regKey.GetValue("text3")
             End If
-            TextBox4.Text = "30"
             If IsNothing(regKey.GetValue("text4")) = False Then
                 TextBox4.Text = regKey.GetValue("text4")
             End If
