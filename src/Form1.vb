@@ -168,7 +168,7 @@ Partial Class Form1
         End If
 
         If CheckBox5.Checked = True Then
-            altitudeTheta = Math.Atan((NumericUpDown3.Value - NumericUpDown1.Value) / CDec(altitudeCount))
+            altitudeTheta = Math.Atan((NumericUpDown3.Value - NumericUpDown1.Value) / CDbl(altitudeCount))
         End If
 
         '選択チェック
@@ -179,6 +179,7 @@ Partial Class Form1
         '---hrmファイル読み込み
         strFileName1 = strFile(ListBox1.SelectedIndex, 0)
         strFileName2 = strFile(ListBox1.SelectedIndex, 1)
+        strNote = strFile(ListBox1.SelectedIndex, 2)
         If File.Exists(strFileName1) = False Then
             TextBox1.Text = TextBox1.Text & "hrmファイルが存在しません。" & vbCrLf
             Exit Sub
@@ -189,6 +190,7 @@ Partial Class Form1
         End If
 
         srHrm = New StreamReader(TextBox2.Text, System.Text.Encoding.Default)
+        srHrm.Close()
 
         Dim srLineNo As Long = 0
 
@@ -386,7 +388,7 @@ Partial Class Form1
 
         'gpx作成
         'XmlDocumentで作成
-        strLine = "<?xml version=""1.0"" encoding=""UTF-8""?><gpx version=""1.1"" creator=""Poor ProTrainer - http://gpxtools.example"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns=""http://www.topografix.com/GPX/1/0"" xsi:schemaLocation=""http://www.topografix.com/GPX/1/1 http://www.topografix.com/GPX/1/1/gpx.xsd""><trk><name>"
+        strLine = "<?xml version=""1.0"" encoding=""UTF-8""?><gpx version=""1.1"" creator=""Poor ProTrainer - http://gpxtools.example"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns=""http://www.topografix.com/GPX/1/1"" xsi:schemaLocation=""http://www.topografix.com/GPX/1/1 http://www.topografix.com/GPX/1/1/gpx.xsd""><trk><name>"
         If strNote = "" Then
             strLine = strLine & pdWaypointDate.ToString("yyyy-MM-dd HH:mm:ss")
         Else
@@ -449,7 +451,7 @@ Partial Class Form1
 
             'ノード追加
             'trk
-            childPoint = xdoc.CreateElement("trkpt")
+            childPoint = xdoc.CreateElement("trkpt", xeRoot.NamespaceURI)
             childPoint.SetAttribute("lat", strLatW)
             childPoint.SetAttribute("lon", strLonW)
             xeTrackSegment.AppendChild(childPoint)
@@ -475,24 +477,24 @@ Partial Class Form1
                 strAltitudeW = srLine.Substring(srLine.LastIndexOf(vbTab) + 1)
                 strLatW1 = srLine.Substring(0, srLine.IndexOf(vbTab))
             End If
-            If CheckBox5.Checked = True Then
+            If CheckBox5.Checked = True And IsNothing(srLine) = False Then
                 strAltitudeW = chgAltitude(strAltitudeW, intW1)
             End If
             '高度を追加
             xtAltitude = xdoc.CreateTextNode(strAltitudeW)
             ' Children are later reached by position (FirstChild, then NextSibling), so ele, time
             ' and extensions must be appended in this order.
-            xeTmp = xdoc.CreateElement("ele")
+            xeTmp = xdoc.CreateElement("ele", xeRoot.NamespaceURI)
             elsTrack.AppendChild(xeTmp)
             elsTrack.FirstChild.AppendChild(xtAltitude)
             '時間を記録する
             '設定値分戻す
             xtTime = xdoc.CreateTextNode(pdLapDate.AddHours(cgTimeZone).ToString("yyyy-MM-ddTHH:mm:ssZ"))
-            xeTime = xdoc.CreateElement("time")
+            xeTime = xdoc.CreateElement("time", xeRoot.NamespaceURI)
             elsTrack.AppendChild(xeTime)
             elsTrack.FirstChild.NextSibling.AppendChild(xtTime)
             'extensions
-            xeTime = xdoc.CreateElement("extensions")
+            xeTime = xdoc.CreateElement("extensions", xeRoot.NamespaceURI)
             elsTrack.AppendChild(xeTime)
             childExtensions = elsTrack.FirstChild.NextSibling.NextSibling
             ' The first column of the matched HR row goes into the extensions element.
@@ -658,7 +660,7 @@ Partial Class Form1
                     intTime1 = Int((dblTmp - (intTime0 * 60 * 60)) / 60)
                     intTime2 = CInt(dblTmp - (intTime0 * 60 * 60) - (intTime1 * 60))
                     strTime0 = intTime0.ToString("00") & ":" & intTime1.ToString("00") & ":" & intTime2.ToString("00")
-                    saWriter.WriteLine("{0},{1},{2},{3},{4},{5}", cntLapR, tbR(intMod, 1), tbR(intMod, 2), tbR(intMod, 3), tbR(intMod, 4), strTime0)
+                    saWriter.WriteLine("{0},""{1}"",{2},{3},{4},{5}", cntLapR, CStr(tbR(intMod, 1)).Replace("""", """"""), tbR(intMod, 2), tbR(intMod, 3), tbR(intMod, 4), strTime0)
                     cntLapR = cntLapR + 1
                 End If
             Next
@@ -673,7 +675,7 @@ Partial Class Form1
             'ラップ情報をウェイポイントとして出力
             For intMod = 0 To tbRmod
                 If tbR(intMod, 5) = True Then
-                    xe0 = xdoc.CreateElement("wpt")
+                    xe0 = xdoc.CreateElement("wpt", xeRoot.NamespaceURI)
                     xe0.SetAttribute("lat", CStr(tbR(intMod, 7)))
                     xe0.SetAttribute("lon", CStr(tbR(intMod, 8)))
                     xeRoot.AppendChild(xe0)
@@ -686,12 +688,12 @@ Partial Class Form1
                     End If
                     '高度
                     xt = xdoc.CreateTextNode(CStr(tbR(intMod, 9)))
-                    xeTime = xdoc.CreateElement("ele")
+                    xeTime = xdoc.CreateElement("ele", xeRoot.NamespaceURI)
                     xe1.AppendChild(xeTime)
                     xe1.FirstChild.AppendChild(xt)
                     '時間
                     xt = xdoc.CreateTextNode(diLapDateW1(intMod).AddHours(cgTimeZone).ToString("yyyy-MM-ddTHH:mm:ssZ"))
-                    xeTime = xdoc.CreateElement("time")
+                    xeTime = xdoc.CreateElement("time", xeRoot.NamespaceURI)
                     xe1.AppendChild(xeTime)
                     xe1.FirstChild.NextSibling.AppendChild(xt)
                     ' Without note names, the waypoint takes its tbR row number.
@@ -701,7 +703,7 @@ Partial Class Form1
                         xt = xdoc.CreateTextNode(intMod.ToString)
                     End If
                     'name
-                    xeTime = xdoc.CreateElement("name")
+                    xeTime = xdoc.CreateElement("name", xeRoot.NamespaceURI)
                     xe1.AppendChild(xeTime)
                     xe1.FirstChild.NextSibling.NextSibling.AppendChild(xt)
                 End If
@@ -885,6 +887,7 @@ Partial Class Form1
                 If intHrmC = 11 Then
 
                     ListBox1.Items.Add(strNote & wd1.ToString(" yyyy/MM/dd ") & wd1.ToString("HH:mm:ss"))
+                    strFile(intIndex, 2) = strNote
                     intIndex = intIndex + 1
                 End If
             End If

@@ -3,7 +3,7 @@ Module Module1
     ''' <summary>
     ''' Row number equals the ListBox1 index of the exercise; at most 1001 rows.
     ''' </summary>
-    Public strFile(1000, 1) As String '0:hrmファイルのパス 1:gpxパス
+    Public strFile(1000, 2) As String '0:hrmファイルのパス 1:gpxパス 2:ノート
     Public strNote As String
 
     Public altitudePeek As Integer

@@ -96,8 +96,15 @@ Public Class Form1Tests
         Return doc
     End Function
 
+    ''' <summary>Selects by a path whose prefix g stands for the namespace of the document's root.</summary>
+    Private Shared Function Nodes(doc As XmlDocument, xpath As String) As XmlNodeList
+        Dim ns As New XmlNamespaceManager(doc.NameTable)
+        ns.AddNamespace("g", doc.DocumentElement.NamespaceURI)
+        Return doc.SelectNodes(xpath, ns)
+    End Function
+
     Private Shared Function Names(doc As XmlDocument) As String()
-        Return doc.SelectNodes("//wpt/name").Cast(Of XmlNode).Select(Function(n) n.InnerText).ToArray()
+        Return Nodes(doc, "//g:wpt/g:name").Cast(Of XmlNode).Select(Function(n) n.InnerText).ToArray()
     End Function
 
     <Fact>
@@ -154,16 +161,19 @@ Public Class Form1Tests
     Public Sub MakeGpxWritesTrackAndLaps()
         Opened()
         Dim doc = MakeGpx()
-        Dim points = doc.SelectNodes("//trkpt")
+        Dim points = Nodes(doc, "//g:trkpt")
         Assert.Equal(40, points.Count)
         Assert.Equal("150,2008-12-31T23:30:05Z,105", String.Join(",", points(5).ChildNodes.Cast(Of XmlNode).Select(Function(n) n.InnerText)))
         Assert.Equal({"Start", "Bridge", "2"}, Names(doc))
-        Assert.Equal("35.0010", doc.SelectNodes("//wpt")(1).Attributes("lat").Value)
+        Assert.Equal("2009-01-01 Hike", Nodes(doc, "/g:gpx/g:trk/g:name")(0).InnerText)
+        Assert.Equal("35.0010", Nodes(doc, "//g:wpt")(1).Attributes("lat").Value)
     End Sub
 
     <Fact>
     Public Sub MakeGpxRules()
         Start()
+        Module1.altitudeCount = 0 ' no exercise has been read yet, as at the program's first start
+        form.CheckBox5.Checked = True
         Assert.Equal("エクササイズが選択されていません", Answer(form.Button2))
 
         Opened()
@@ -174,7 +184,7 @@ Public Class Form1Tests
         form.CheckBox6.Checked = False
         Dim doc = MakeGpx()
         Assert.Equal({"0", "1", "2"}, Names(doc))
-        Assert.Equal("2009-01-01T08:30:30Z", doc.SelectNodes("//wpt/time")(2).InnerText)
+        Assert.Equal("2009-01-01T08:30:30Z", Nodes(doc, "//g:wpt/g:time")(2).InnerText)
 
         form.ListBox1.SelectedIndex = 1
         form.Button2.PerformClick()
@@ -191,7 +201,7 @@ Public Class Form1Tests
         form.NumericUpDown1.Value = 120
         form.NumericUpDown2.Value = 320
         form.NumericUpDown3.Value = 215
-        Dim ele = MakeGpx().SelectNodes("//trkpt/ele")
+        Dim ele = Nodes(MakeGpx(), "//g:trkpt/g:ele")
         Assert.Equal({"120", "320", "215"}, {ele(0).InnerText, ele(20).InnerText, ele(39).InnerText})
     End Sub
 
@@ -200,9 +210,9 @@ Public Class Form1Tests
         Opened()
         Assert.StartsWith("csvファイルを作成しました。", Answer(form.Button4))
         Assert.Equal({"No,名称,着時間,発時間,休憩時間,区間タイム",
-                      "1,Start,2009-01-01 08:30:00,,,00:00:00",
-                      "2,Bridge,2009-01-01 08:30:10,2009-01-01 08:30:20,00:00:10,00:00:10",
-                      "3,2,2009-01-01 08:30:30,,,00:00:10"},
+                      "1,""Start"",2009-01-01 08:30:00,,,00:00:00",
+                      "2,""Bridge"",2009-01-01 08:30:10,2009-01-01 08:30:20,00:00:10,00:00:10",
+                      "3,""2"",2009-01-01 08:30:30,,,00:00:10"},
                      Encoding.GetEncoding("shift_jis").GetString(File.ReadAllBytes(Path.Combine(dir, "20090101_083000.csv"))).Split({vbCrLf, vbLf}, StringSplitOptions.RemoveEmptyEntries))
     End Sub
 
