@@ -17,22 +17,22 @@ Partial Class Form1
     ''' module values must come from subHrmSearch on the same file.
     ''' </summary>
     Private Function chgAltitude(ByVal altitude As String, ByVal alCount As Long) As String
-        Dim iPeek As Integer, iResult As Integer
-        Dim iTmp As Integer, iBefore As Integer
+        Dim iShifted As Integer, iResult As Integer
+        Dim iPeakShifted As Integer, iBefore As Integer
         iBefore = CInt(altitude)
-        ' iTmp is the recorded peak after the straight start/end shift. Example: start 100 set to
-        ' 150, end 120 set to 150, peak 900 at row 500 of 1000. The shift is 50 at row 0 and 30 at
-        ' row 1000, so iTmp = 900 + 50 - 20*0.5 = 940.
-        iTmp = CInt(altitudePeek + (NumericUpDown1.Value - altitudeStart) + (NumericUpDown3.Value - altitudeEnd - (NumericUpDown1.Value - altitudeStart)) * (altitudeCountPeek / altitudeCount))
+        ' iPeakShifted is the recorded peak after the straight start/end shift. Example: start 100
+        ' set to 150, end 120 set to 150, peak 900 at row 500 of 1000. The shift is 50 at row 0 and
+        ' 30 at row 1000, so iPeakShifted = 900 + 50 - 20*0.5 = 940.
+        iPeakShifted = CInt(altitudePeak + (NumericUpDown1.Value - altitudeStart) + (NumericUpDown3.Value - altitudeEnd - (NumericUpDown1.Value - altitudeStart)) * (altitudeCountPeak / altitudeCount))
         ' Straight-line shift for this row: the start offset at row 0 blends into the end offset
         ' at row altitudeCount.
-        iPeek = CInt(iBefore + (NumericUpDown1.Value - altitudeStart) + (NumericUpDown3.Value - altitudeEnd - (NumericUpDown1.Value - altitudeStart)) * (alCount / altitudeCount))
-        ' Triangular lift: zero at the first and last row, full (NumericUpDown2 - iTmp) at the
-        ' peak row. The peak then lands on the entered value, 940 + 60 = 1000 in the example.
-        If (alCount <= altitudeCountPeek) Then
-            iResult = CInt(iPeek + alCount * (NumericUpDown2.Value - iTmp) / altitudeCountPeek)
+        iShifted = CInt(iBefore + (NumericUpDown1.Value - altitudeStart) + (NumericUpDown3.Value - altitudeEnd - (NumericUpDown1.Value - altitudeStart)) * (alCount / altitudeCount))
+        ' Triangular lift: zero at the first and last row, full (NumericUpDown2 - iPeakShifted) at
+        ' the peak row. The peak then lands on the entered value, 940 + 60 = 1000 in the example.
+        If (alCount <= altitudeCountPeak) Then
+            iResult = CInt(iShifted + alCount * (NumericUpDown2.Value - iPeakShifted) / altitudeCountPeak)
         Else
-            iResult = CInt(iPeek + (altitudeCount - alCount) * (NumericUpDown2.Value - iTmp) / (altitudeCount - altitudeCountPeek))
+            iResult = CInt(iShifted + (altitudeCount - alCount) * (NumericUpDown2.Value - iPeakShifted) / (altitudeCount - altitudeCountPeak))
         End If
         chgAltitude = Math.Round(iResult).ToString
     End Function
@@ -65,37 +65,37 @@ Partial Class Form1
             End If
         Loop
         ' Starts at the controls' minimum so any recorded value can become the peak.
-        altitudePeek = -7000
+        altitudePeak = -7000
         altitudeCount = 0
-        altitudeCountPeek = 0
+        altitudeCountPeak = 0
         srLine = srHrm.ReadLine()
         altitudeCount = altitudeCount + 1
         altitudeStart = CInt(srLine.Substring(srLine.LastIndexOf(vbTab) + 1))
 
         Do While srHrm.Peek <> -1
             srTmp = srLine.Substring(srLine.LastIndexOf(vbTab) + 1)
-            If CInt(srTmp) > altitudePeek Then
-                altitudePeek = CInt(srTmp)
-                altitudeCountPeek = altitudeCount
+            If CInt(srTmp) > altitudePeak Then
+                altitudePeak = CInt(srTmp)
+                altitudeCountPeak = altitudeCount
             End If
             srLine = srHrm.ReadLine()
             altitudeCount = altitudeCount + 1
         Loop
         altitudeEnd = CInt(srLine.Substring(srLine.LastIndexOf(vbTab) + 1))
-        If altitudeEnd > altitudePeek Then
-            altitudePeek = altitudeEnd
-            altitudeCountPeek = altitudeCount
+        If altitudeEnd > altitudePeak Then
+            altitudePeak = altitudeEnd
+            altitudeCountPeak = altitudeCount
         End If
         srHrm.Close()
 
         ' Values outside -7000..7000 make the Value setter throw.
         NumericUpDown1.Value = CDec(altitudeStart)
-        NumericUpDown2.Value = CDec(altitudePeek)
+        NumericUpDown2.Value = CDec(altitudePeak)
         NumericUpDown3.Value = CDec(altitudeEnd)
         srAlBegin = "開始　：" & altitudeStart.ToString("#,###") & "(m)" & _
-             vbCrLf & "最高点：" & altitudePeek.ToString("#,###") & "(m)" & vbCrLf & "終了　：" & altitudeEnd.ToString("#,###") & "(m)"
+             vbCrLf & "最高点：" & altitudePeak.ToString("#,###") & "(m)" & vbCrLf & "終了　：" & altitudeEnd.ToString("#,###") & "(m)"
         TextBox1.Text = TextBox1.Text & "高度情報" & vbCrLf & srAlBegin & vbCrLf
-        TextBox1.Text = TextBox1.Text & "高度データ数：" & altitudeCount & "  最高点：" & altitudeCountPeek & vbCrLf
+        TextBox1.Text = TextBox1.Text & "高度データ数：" & altitudeCount & "  最高点：" & altitudeCountPeak & vbCrLf
     End Sub
 
     ''' <summary>

@@ -6,9 +6,9 @@ Module Module1
     Public strFile(1000, 2) As String '0:hrmファイルのパス 1:gpxパス 2:ノート
     Public strNote As String
 
-    Public altitudePeek As Integer
+    Public altitudePeak As Integer
     Public altitudeCount As Long
-    Public altitudeCountPeek As Long
+    Public altitudeCountPeak As Long
     Public altitudeTheta As Double
     Public altitudeStart As Integer
     Public altitudeEnd As Integer
