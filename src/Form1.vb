@@ -109,7 +109,7 @@ Partial Class Form1
         '---hrmファイル読み込み用変数
         Dim srHrm As StreamReader
         Dim intMod As Integer
-        Dim nmbLap As Integer
+        Dim nmbInterval As Integer
         Dim cntLap As Integer, ltbLap() As TimeSpan
         Dim lpNote() As Boolean
         Dim cntLapR As Integer
@@ -131,7 +131,7 @@ Partial Class Form1
 
         Dim strLatW As String, strLonW As String, strAltitudeW As String
         Dim strLat1 As String, strLon1 As String, strAltitude1 As String
-        Dim strLatW1 As String
+        Dim strHeartRateW As String
         Dim sLapDate1 As DateTime
         Dim dtTmp As DateTime
         Dim intW1 As Long
@@ -145,9 +145,9 @@ Partial Class Form1
         Dim dtTmp1 As TimeSpan
         Dim intTime0 As Integer, intTime1 As Integer, intTime2 As Integer
         Dim strTime0 As String
-        Dim bGo As Boolean
-        Dim bDistance As Boolean
-        Dim bAltitude As Boolean
+        Dim bTime As Boolean
+        Dim bLongitude As Boolean
+        Dim bLatitude As Boolean
         Dim xdoc As XmlDocument
         Dim xe0 As XmlElement, xe1 As XmlElement
         Dim xt As XmlText
@@ -209,7 +209,7 @@ Partial Class Form1
         '---各ラップデータを格納する配列を生成
         ReDim ltbLap(1000)
         cntLap = 1
-        nmbLap = 5 '初期値5秒
+        nmbInterval = 5 '初期値5秒
         ReDim lpNote(1000)
         cntLapR = 1
         ' Entry 0 is the start at zero offset; laps fill from 1, up to 1000.
@@ -226,7 +226,7 @@ Partial Class Form1
             If srLine.IndexOf("Interval") = 0 Then
                 TextBox1.Text = TextBox1.Text & "found [Interval] srLineNo:" & srLineNo & vbCrLf
                 ' Seconds between HRData rows; stays 5 when no Interval line exists.
-                nmbLap = Integer.Parse(srLine.Substring(srLine.LastIndexOf("=") + 1))
+                nmbInterval = Integer.Parse(srLine.Substring(srLine.LastIndexOf("=") + 1))
             End If
             If srLine = "[Note]" Then
                 TextBox1.Text = TextBox1.Text & "found [Note] srLineNo:" & srLineNo & vbCrLf
@@ -413,16 +413,16 @@ Partial Class Form1
         cntLapW1 = 0
         ReDim inAltitude(cntLap)
 
-        Dim altnode As XmlElement
-        Dim nodeWpt As XmlElement
+        Dim nodeTrack As XmlElement
+        Dim nodeSegment As XmlElement
         Dim nodePoint As XmlElement
         Dim nodeTmp As XmlElement
         Dim node As XmlElement
         ' The next sibling holds the track. Its first child's first child is the first track
         ' point, and each point's first child must be its time element.
-        altnode = nodeMain.NextSibling
-        nodeWpt = altnode.FirstChild
-        nodePoint = nodeWpt.FirstChild
+        nodeTrack = nodeMain.NextSibling
+        nodeSegment = nodeTrack.FirstChild
+        nodePoint = nodeSegment.FirstChild
         nodeTmp = nodePoint.FirstChild
         st = nodeTmp.FirstChild.Value.IndexOf("T")
         en = nodeTmp.FirstChild.Value.IndexOf("Z")
@@ -465,7 +465,7 @@ Partial Class Form1
 
             'GPXのポイント時刻まで、HRMデータのサーチ対象を動かす
             Do While pdLapDate > dtTmp
-                dtTmp = dtTmp.AddSeconds(nmbLap)
+                dtTmp = dtTmp.AddSeconds(nmbInterval)
                 srLine = srHrm.ReadLine()
                 srLineNo = srLineNo + 1
                 intW1 = intW1 + 1
@@ -475,7 +475,7 @@ Partial Class Form1
                 TextBox1.Text = TextBox1.Text & "srLineNo:" & srLineNo & vbCrLf
             Else
                 strAltitudeW = srLine.Substring(srLine.LastIndexOf(vbTab) + 1)
-                strLatW1 = srLine.Substring(0, srLine.IndexOf(vbTab))
+                strHeartRateW = srLine.Substring(0, srLine.IndexOf(vbTab))
             End If
             If CheckBox5.Checked = True And IsNothing(srLine) = False Then
                 strAltitudeW = chgAltitude(strAltitudeW, intW1)
@@ -498,7 +498,7 @@ Partial Class Form1
             elsTrack.AppendChild(xeTime)
             childExtensions = elsTrack.FirstChild.NextSibling.NextSibling
             ' The first column of the matched HR row goes into the extensions element.
-            xtAltitude = xdoc.CreateTextNode(strLatW1)
+            xtAltitude = xdoc.CreateTextNode(strHeartRateW)
             xeTmp = xdoc.CreateElement("kashmir3d", "aux1", "dummy")
             childExtensions.AppendChild(xeTmp)
             childExtensions.FirstChild.AppendChild(xtAltitude)
@@ -610,27 +610,27 @@ Partial Class Form1
             ' 時間、緯度、経度が定数以下なら休憩と判定する。
             For intMod = 1 To tbRmod
 
-                bGo = False
-                bAltitude = False
-                bDistance = False
+                bTime = False
+                bLatitude = False
+                bLongitude = False
                 dblTmp = CDbl(tbR(intMod, 6))
                 ' Both text boxes go through Double.Parse, so non-numeric text throws here.
                 If dblTmp <= Double.Parse(TextBox4.Text) * 60 Then
-                    bGo = True
+                    bTime = True
                 End If
                 dblDiff = Math.Abs(Double.Parse(CStr(tbR(intMod - 1, 7))) - Double.Parse(CStr(tbR(intMod, 7))))
                 If dblDiff <= Double.Parse(TextBox3.Text) Then
-                    bAltitude = True
+                    bLatitude = True
                 End If
                 ' Latitude and longitude are compared one at a time in degrees, not as a distance.
                 ' With 0.0003, each may differ by up to 0.0003.
                 dblDiff = Math.Abs(Double.Parse(CStr(tbR(intMod - 1, 8))) - Double.Parse(CStr(tbR(intMod, 8))))
                 If dblDiff <= Double.Parse(TextBox3.Text) Then
-                    bDistance = True
+                    bLongitude = True
                 End If
                 ' The stop is folded into the lap before it, which gets this row's arrival as its
                 ' departure and this row's segment time as its rest; 1830 seconds gives 00:30:30.
-                If bGo = True And bAltitude = True And bDistance = True Then
+                If bTime = True And bLatitude = True And bLongitude = True Then
                     'trueなデータは使用しないにして、休憩前の行の発時間に次の行の着時間を入れる
                     tbR(intMod, 5) = False
                     tbR(intMod - 1, 3) = tbR(intMod, 2)
