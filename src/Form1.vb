@@ -494,14 +494,14 @@ Partial Class Form1
             elsTrack.AppendChild(xeTime)
             elsTrack.FirstChild.NextSibling.AppendChild(xtTime)
             'extensions
-            xeTime = xdoc.CreateElement("extensions", xeRoot.NamespaceURI)
-            elsTrack.AppendChild(xeTime)
+            xeTmp = xdoc.CreateElement("extensions", xeRoot.NamespaceURI)
+            elsTrack.AppendChild(xeTmp)
             childExtensions = elsTrack.FirstChild.NextSibling.NextSibling
             ' The first column of the matched HR row goes into the extensions element.
-            xtAltitude = xdoc.CreateTextNode(strHeartRateW)
+            xt = xdoc.CreateTextNode(strHeartRateW)
             xeTmp = xdoc.CreateElement("kashmir3d", "aux1", "dummy")
             childExtensions.AppendChild(xeTmp)
-            childExtensions.FirstChild.AppendChild(xtAltitude)
+            childExtensions.FirstChild.AppendChild(xt)
 
             ' A lap whose time equals this point's time takes its position. A lap whose time has
             ' already passed takes the position held in strLat1, strLon1 and strAltitude1, or this
@@ -688,8 +688,8 @@ Partial Class Form1
                     End If
                     '高度
                     xt = xdoc.CreateTextNode(CStr(tbR(intMod, 9)))
-                    xeTime = xdoc.CreateElement("ele", xeRoot.NamespaceURI)
-                    xe1.AppendChild(xeTime)
+                    xeTmp = xdoc.CreateElement("ele", xeRoot.NamespaceURI)
+                    xe1.AppendChild(xeTmp)
                     xe1.FirstChild.AppendChild(xt)
                     '時間
                     xt = xdoc.CreateTextNode(diLapDateW1(intMod).AddHours(cgTimeZone).ToString("yyyy-MM-ddTHH:mm:ssZ"))
@@ -703,8 +703,8 @@ Partial Class Form1
                         xt = xdoc.CreateTextNode(intMod.ToString)
                     End If
                     'name
-                    xeTime = xdoc.CreateElement("name", xeRoot.NamespaceURI)
-                    xe1.AppendChild(xeTime)
+                    xeTmp = xdoc.CreateElement("name", xeRoot.NamespaceURI)
+                    xe1.AppendChild(xeTmp)
                     xe1.FirstChild.NextSibling.NextSibling.AppendChild(xt)
                 End If
             Next
