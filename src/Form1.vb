@@ -34,7 +34,7 @@ Partial Class Form1
         Else
             iResult = CInt(iShifted + (altitudeCount - alCount) * (NumericUpDown2.Value - iPeakShifted) / (altitudeCount - altitudeCountPeak))
         End If
-        chgAltitude = Math.Round(iResult).ToString
+        chgAltitude = iResult.ToString
     End Function
 
     ''' <summary>
@@ -89,9 +89,9 @@ Partial Class Form1
         srHrm.Close()
 
         ' Values outside -7000..7000 make the Value setter throw.
-        NumericUpDown1.Value = CDec(altitudeStart)
-        NumericUpDown2.Value = CDec(altitudePeak)
-        NumericUpDown3.Value = CDec(altitudeEnd)
+        NumericUpDown1.Value = altitudeStart
+        NumericUpDown2.Value = altitudePeak
+        NumericUpDown3.Value = altitudeEnd
         srAlBegin = "開始　：" & altitudeStart.ToString("#,###") & "(m)" & _
              vbCrLf & "最高点：" & altitudePeak.ToString("#,###") & "(m)" & vbCrLf & "終了　：" & altitudeEnd.ToString("#,###") & "(m)"
         TextBox1.Text = TextBox1.Text & "高度情報" & vbCrLf & srAlBegin & vbCrLf
@@ -417,7 +417,6 @@ Partial Class Form1
         Dim nodeSegment As XmlElement
         Dim nodePoint As XmlElement
         Dim nodeTmp As XmlElement
-        Dim node As XmlElement
         ' The next sibling holds the track. Its first child's first child is the first track
         ' point, and each point's first child must be its time element.
         nodeTrack = nodeMain.NextSibling
@@ -442,7 +441,6 @@ Partial Class Form1
             Application.DoEvents()
             'ポイント時刻
             nodeTmp = nodePoint.FirstChild
-            node = nodeTmp.NextSibling
             st = nodeTmp.FirstChild.Value.IndexOf("T")
             en = nodeTmp.FirstChild.Value.IndexOf("Z")
             pdLapDate = CDate(nodeTmp.FirstChild.Value.Substring(0, st) & " " & nodeTmp.FirstChild.Value.Substring(st + 1, en - st - 1))
@@ -516,7 +514,6 @@ Partial Class Form1
                     tbRmod = tbRmod + 1
                 End If
 
-                dtTmp1 = diLapDateW(intMod).Subtract(pdLapDate)
                 If dtTmp1.TotalSeconds < 0 Then
                     If IsNothing(strLat1) Or IsNothing(strLon1) Or IsNothing(strAltitude1) Then
                         inLat(intMod) = strLatW
