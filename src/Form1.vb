@@ -65,7 +65,7 @@ Partial Class Form1
             End If
         Loop
         ' Starts at the controls' minimum so any recorded value can become the peak.
-        altitudePeak = -7000
+        altitudePeak = NumericUpDown2.Minimum
         altitudeCount = 0
         altitudeCountPeak = 0
         srLine = srHrm.ReadLine()
@@ -213,7 +213,7 @@ Partial Class Form1
         ReDim lpNote(1000)
         cntLapR = 1
         ' Entry 0 is the start at zero offset; laps fill from 1, up to 1000.
-        ltbLap(0) = TimeSpan.Parse("00:00:00")
+        ltbLap(0) = TimeSpan.Zero
         lpNote(0) = False
 
         'hrmファイルから総ラップ数を数えるとともに、
