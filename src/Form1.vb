@@ -122,7 +122,7 @@ Partial Class Form1
 
         '---gpxファイル生成していく変数
         Dim elsTrack As XmlElement
-        Dim pdLapDate As DateTime, pdWaypointDate As DateTime
+        Dim pdPointDate As DateTime, pdStartDate As DateTime
         Dim cntLapSearch As Integer
         Dim inLat As String()
         Dim inLon As String()
@@ -132,9 +132,9 @@ Partial Class Form1
         Dim strLatW As String, strLonW As String, strAltitudeW As String
         Dim strLat1 As String, strLon1 As String, strAltitude1 As String
         Dim strHeartRateW As String
-        Dim sLapDate1 As DateTime
-        Dim dtTmp As DateTime
-        Dim intW1 As Long
+        Dim sPointDate1 As DateTime
+        Dim dtHrmDate As DateTime
+        Dim intHrmRow As Long
         Dim cntLapW1 As Integer
 
         Dim childExtensions As XmlElement
@@ -364,13 +364,13 @@ Partial Class Form1
         en = nodeMain.FirstChild.Value.IndexOf("Z")
         ' The text between "T" and "Z" becomes the time part, so the value must contain both
         ' letters.
-        pdWaypointDate = CDate(nodeMain.FirstChild.Value.Substring(0, st) & " " & nodeMain.FirstChild.Value.Substring(st + 1, en - st - 1))
-        TextBox1.Text = TextBox1.Text & "Start Time:" & pdWaypointDate & vbCrLf
+        pdStartDate = CDate(nodeMain.FirstChild.Value.Substring(0, st) & " " & nodeMain.FirstChild.Value.Substring(st + 1, en - st - 1))
+        TextBox1.Text = TextBox1.Text & "Start Time:" & pdStartDate & vbCrLf
 
         For intMod = 0 To cntLap
             'ラップタイムを加算
             'hrm、gpxでは休憩も加算すすめている
-            diLapDateW(intMod) = pdWaypointDate.Add(ltbLap(intMod))
+            diLapDateW(intMod) = pdStartDate.Add(ltbLap(intMod))
             TextBox1.Text = TextBox1.Text & "LapDate(" & intMod & "):" & diLapDateW(intMod) & vbCrLf
         Next
 
@@ -390,11 +390,11 @@ Partial Class Form1
         'XmlDocumentで作成
         strLine = "<?xml version=""1.0"" encoding=""UTF-8""?><gpx version=""1.1"" creator=""Poor ProTrainer - http://gpxtools.example"" xmlns:xsi=""http://www.w3.org/2001/XMLSchema-instance"" xmlns=""http://www.topografix.com/GPX/1/1"" xsi:schemaLocation=""http://www.topografix.com/GPX/1/1 http://www.topografix.com/GPX/1/1/gpx.xsd""><trk><name>"
         If strNote = "" Then
-            strLine = strLine & pdWaypointDate.ToString("yyyy-MM-dd HH:mm:ss")
+            strLine = strLine & pdStartDate.ToString("yyyy-MM-dd HH:mm:ss")
         Else
             ' SecurityElement.Escape keeps characters such as & and < in the note from breaking
             ' LoadXml.
-            strLine = strLine & pdWaypointDate.ToString("yyyy-MM-dd ") & System.Security.SecurityElement.Escape(strNote)
+            strLine = strLine & pdStartDate.ToString("yyyy-MM-dd ") & System.Security.SecurityElement.Escape(strNote)
         End If
         strLine = strLine & "</name><trkseg></trkseg></trk></gpx>"
 
@@ -425,17 +425,17 @@ Partial Class Form1
         nodeTmp = nodePoint.FirstChild
         st = nodeTmp.FirstChild.Value.IndexOf("T")
         en = nodeTmp.FirstChild.Value.IndexOf("Z")
-        pdLapDate = CDate(nodeTmp.FirstChild.Value.Substring(0, st) & " " & nodeTmp.FirstChild.Value.Substring(st + 1, en - st - 1))
+        pdPointDate = CDate(nodeTmp.FirstChild.Value.Substring(0, st) & " " & nodeTmp.FirstChild.Value.Substring(st + 1, en - st - 1))
         'hrmとgpxの開始が分ずれている場合
-        If diLapDateW(0) <> pdLapDate Then
-            diLapDateW(0) = pdLapDate
+        If diLapDateW(0) <> pdPointDate Then
+            diLapDateW(0) = pdPointDate
             TextBox1.Text = TextBox1.Text & "Change LapDate(0):" & diLapDateW(0) & vbCrLf
         End If
         srLine = srHrm.ReadLine()
         srLineNo = srLineNo + 1
         '秒を同期させる
-        dtTmp = pdWaypointDate   '開始基準
-        intW1 = 1
+        dtHrmDate = pdStartDate   '開始基準
+        intHrmRow = 1
         'トラックポイント一覧をサーチ
         Do Until IsNothing(nodePoint) = True
             Application.DoEvents()
@@ -443,7 +443,7 @@ Partial Class Form1
             nodeTmp = nodePoint.FirstChild
             st = nodeTmp.FirstChild.Value.IndexOf("T")
             en = nodeTmp.FirstChild.Value.IndexOf("Z")
-            pdLapDate = CDate(nodeTmp.FirstChild.Value.Substring(0, st) & " " & nodeTmp.FirstChild.Value.Substring(st + 1, en - st - 1))
+            pdPointDate = CDate(nodeTmp.FirstChild.Value.Substring(0, st) & " " & nodeTmp.FirstChild.Value.Substring(st + 1, en - st - 1))
             strLatW = nodePoint.GetAttribute("lat")
             strLonW = nodePoint.GetAttribute("lon")
 
@@ -462,11 +462,11 @@ Partial Class Form1
             cntLapW1 = cntLapW1 + 1
 
             'GPXのポイント時刻まで、HRMデータのサーチ対象を動かす
-            Do While pdLapDate > dtTmp
-                dtTmp = dtTmp.AddSeconds(nmbInterval)
+            Do While pdPointDate > dtHrmDate
+                dtHrmDate = dtHrmDate.AddSeconds(nmbInterval)
                 srLine = srHrm.ReadLine()
                 srLineNo = srLineNo + 1
-                intW1 = intW1 + 1
+                intHrmRow = intHrmRow + 1
             Loop
             '最後に来たときに、スキップ対象に
             If IsNothing(srLine) = True Then
@@ -476,7 +476,7 @@ Partial Class Form1
                 strHeartRateW = srLine.Substring(0, srLine.IndexOf(vbTab))
             End If
             If CheckBox5.Checked = True And IsNothing(srLine) = False Then
-                strAltitudeW = chgAltitude(strAltitudeW, intW1)
+                strAltitudeW = chgAltitude(strAltitudeW, intHrmRow)
             End If
             '高度を追加
             xtAltitude = xdoc.CreateTextNode(strAltitudeW)
@@ -487,7 +487,7 @@ Partial Class Form1
             elsTrack.FirstChild.AppendChild(xtAltitude)
             '時間を記録する
             '設定値分戻す
-            xtTime = xdoc.CreateTextNode(pdLapDate.AddHours(cgTimeZone).ToString("yyyy-MM-ddTHH:mm:ssZ"))
+            xtTime = xdoc.CreateTextNode(pdPointDate.AddHours(cgTimeZone).ToString("yyyy-MM-ddTHH:mm:ssZ"))
             xeTime = xdoc.CreateElement("time", xeRoot.NamespaceURI)
             elsTrack.AppendChild(xeTime)
             elsTrack.FirstChild.NextSibling.AppendChild(xtTime)
@@ -505,12 +505,12 @@ Partial Class Form1
             ' already passed takes the position held in strLat1, strLon1 and strAltitude1, or this
             ' point's if none is held yet. tbRmod moves forward with each match.
             For intMod = tbRmod To cntLap
-                dtTmp1 = diLapDateW(intMod).Subtract(pdLapDate)
+                dtTmp1 = diLapDateW(intMod).Subtract(pdPointDate)
                 If dtTmp1.TotalSeconds = 0 Then
                     inLat(intMod) = strLatW
                     inLon(intMod) = strLonW
                     inAltitude(intMod) = strAltitudeW
-                    TextBox1.Text = TextBox1.Text & "found:" & pdLapDate & " lat:" & strLatW & " lon:" & strLonW & " altitude:" & inAltitude(intMod) & " srLineNo:" & srLineNo & vbCrLf
+                    TextBox1.Text = TextBox1.Text & "found:" & pdPointDate & " lat:" & strLatW & " lon:" & strLonW & " altitude:" & inAltitude(intMod) & " srLineNo:" & srLineNo & vbCrLf
                     tbRmod = tbRmod + 1
                 End If
 
@@ -524,13 +524,13 @@ Partial Class Form1
                         inLon(intMod) = strLon1
                         inAltitude(intMod) = strAltitude1
                     End If
-                    TextBox1.Text = TextBox1.Text & "found:" & sLapDate1 & " lat:" & strLat1 & " lon:" & strLon1 & " altitude:" & strAltitude1 & " srLineNo:" & srLineNo & vbCrLf
+                    TextBox1.Text = TextBox1.Text & "found:" & sPointDate1 & " lat:" & strLat1 & " lon:" & strLon1 & " altitude:" & strAltitude1 & " srLineNo:" & srLineNo & vbCrLf
                     tbRmod = tbRmod + 1
                 End If
                 strLon1 = strLonW
                 strLat1 = strLatW
                 strAltitude1 = strAltitudeW
-                sLapDate1 = pdLapDate
+                sPointDate1 = pdPointDate
             Next
             nodePoint = nodePoint.NextSibling
         Loop
@@ -641,7 +641,7 @@ Partial Class Form1
         End If
 
         '---to csv
-        strFileName2 = strPath & pdWaypointDate.ToString("yyyyMMdd_HHmmss") & ".csv"
+        strFileName2 = strPath & pdStartDate.ToString("yyyyMMdd_HHmmss") & ".csv"
         '保存
         If iClick = 2 Then
             Dim saWriter As StreamWriter
@@ -707,7 +707,7 @@ Partial Class Form1
             Next
         End If
 
-        strFileName2 = strPath & pdWaypointDate.ToString("yyyyMMdd_HHmmss") & ".gpx"
+        strFileName2 = strPath & pdStartDate.ToString("yyyyMMdd_HHmmss") & ".gpx"
         If iClick = 1 Then
             Try
                 xdoc.Save(strFileName2)
