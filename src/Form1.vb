@@ -474,9 +474,9 @@ Partial Class Form1
             Else
                 strAltitudeW = srLine.Substring(srLine.LastIndexOf(vbTab) + 1)
                 strHeartRateW = srLine.Substring(0, srLine.IndexOf(vbTab))
-            End If
-            If CheckBox5.Checked = True And IsNothing(srLine) = False Then
-                strAltitudeW = chgAltitude(strAltitudeW, intHrmRow)
+                If CheckBox5.Checked = True Then
+                    strAltitudeW = chgAltitude(strAltitudeW, intHrmRow)
+                End If
             End If
             '高度を追加
             xtAltitude = xdoc.CreateTextNode(strAltitudeW)
